@@ -104,6 +104,7 @@ Public Class cZipper
     Public Function UnZip(ByVal sInput As String, ByVal sPath As String) As Integer
         Dim sPathDir As String
         Dim sFileName As String
+        Dim sEntryName As String
         Dim sChunkData(2048) As [Byte]
         Dim lSize As Integer
         Dim objFile As System.IO.FileStream
@@ -113,17 +114,18 @@ Public Class cZipper
 
         objEntry = objZipStream.GetNextEntry()
         While objEntry IsNot Nothing
-            ' sPath is joined to the entry name with no separator, so names are expected to begin
-            ' with "\" as ZipFile writes them.
-            sPathDir = sPath & System.IO.Path.GetDirectoryName(objEntry.Name)
-            sFileName = sPath & "\" & System.IO.Path.GetFileName(objEntry.Name)
+            ' SharpZipLib stores entry names without a leading separator, so "\" is put back in
+            ' front before the name is joined to sPath.
+            sEntryName = "\" & objEntry.Name
+            sPathDir = sPath & System.IO.Path.GetDirectoryName(sEntryName)
+            sFileName = sPath & "\" & System.IO.Path.GetFileName(sEntryName)
 
             ' Entries whose name resolves outside sPath, e.g. through "..", are skipped.
-            If IsInsideFolder(sPath, sPath & objEntry.Name) Then
+            If IsInsideFolder(sPath, sPath & sEntryName) Then
                 System.IO.Directory.CreateDirectory(sPathDir)
 
                 If sFileName <> String.Empty Then
-                    objFile = System.IO.File.Create(sPath & objEntry.Name)
+                    objFile = System.IO.File.Create(sPath & sEntryName)
 
                     lSize = 2048
                     While True
@@ -156,19 +158,19 @@ Public Class cZipper
         Dim lIndexSlash As Integer
         Dim lIndexLevel As Integer
 
-        ' Start at the last backslash so the entry name keeps the file name; each level below
-        ' steps back one more backslash.
-        lIndexSlash = sInput.LastIndexOf("\", sInput.Length - 1, sInput.Length)
+        ' Start at the last separator ("\" on Windows) so the entry name keeps the file name;
+        ' each level below steps back one more separator.
+        lIndexSlash = sInput.LastIndexOf(System.IO.Path.DirectorySeparatorChar, sInput.Length - 1, sInput.Length)
         lIndexLevel = 0
         lLenCurr = 0
 
         ' Each level keeps one more parent folder in the entry name, e.g. "C:\db\a\b.bak" at level
         ' 1 gives "\a\b.bak".
         For lIndexLevel = 0 To iLevel - 1 Step 1
-            lIndexSlash = sInput.LastIndexOf("\", lIndexSlash - 1, lIndexSlash)
+            lIndexSlash = sInput.LastIndexOf(System.IO.Path.DirectorySeparatorChar, lIndexSlash - 1, lIndexSlash)
         Next lIndexLevel
 
-        ' With too few backslashes the whole input path becomes the entry name.
+        ' With too few separators the whole input path becomes the entry name.
         If lIndexSlash < 0 Then
             lIndexSlash = 0
         End If
