@@ -29,6 +29,7 @@ Public Class SqlServerStandIn
 
     Public Sub Dispose() Implements IDisposable.Dispose
         StandIn.Kill()
+        Directory.Delete(DataFolder, True)
     End Sub
 End Class
 
