@@ -32,8 +32,6 @@ Public Class TdsConnection
                     Case &H1
                         Dim HeadersLength As Integer = BitConverter.ToInt32(Payload, 0)
                         Execute(Encoding.Unicode.GetString(Payload, HeadersLength, Payload.Length - HeadersLength), Database, Answer)
-                    Case &H6
-                        Answer.Done(&H20, 0)
                     Case Else
                         Exit While
                 End Select
