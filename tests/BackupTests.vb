@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Text.RegularExpressions
 Imports ICSharpCode.SharpZipLib.Zip
 Imports TalsaTia
 Imports Xunit
@@ -94,8 +93,9 @@ Public Class BackupTests
             Next
         End Using
         Assert.Contains("Shop", AttachedDatabases())
-        Assert.Contains("Backup of database: Shop at ", Mail())
-        Assert.Contains(" succeeded.", Mail())
+        Dim Message As String = Mail()
+        Assert.Contains("Backup of database: Shop at ", Message)
+        Assert.Contains(" succeeded.", Message)
     End Sub
 
     <Fact>

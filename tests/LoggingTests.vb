@@ -5,7 +5,7 @@ Imports Xunit
 Public Class LoggingTests
     <Fact>
     Public Sub WriteLogAppendsAndRotatesPastMaxLogSize()
-        Dim Folder As String = New ApplicationServices.ApplicationBase().Info.DirectoryPath
+        Dim Folder As String = BackupTests.ProgramFolder
         Dim LogFile As String = Path.Combine(Folder, "RotateTest.log")
         For Each OldFile As String In Directory.GetFiles(Folder, "RotateTest*.log")
             File.Delete(OldFile)

@@ -3,7 +3,7 @@ Imports TalsaTia
 Imports Xunit
 
 Public Class SettingsTests
-    Private ReadOnly SettingsFile As String = Path.Combine(New ApplicationServices.ApplicationBase().Info.DirectoryPath, "Settings.xml")
+    Private ReadOnly SettingsFile As String = Path.Combine(BackupTests.ProgramFolder, "Settings.xml")
 
     <Fact>
     Public Sub SaveThenLoadGivesBackEveryField()
