@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports ICSharpCode.SharpZipLib.Zip
 Imports TalsaTia
 Imports Xunit
@@ -93,18 +94,75 @@ Public Class BackupTests
             Next
         End Using
         Assert.Contains("Shop", AttachedDatabases())
+        ' Other programs can use the database again, side by side.
+        Using Form As New frmMain, First = Form.OpenConnection(Sql.Server, SqlServerStandIn.User, SqlServerStandIn.Password, "Shop"),
+                Second = Form.OpenConnection(Sql.Server, SqlServerStandIn.User, SqlServerStandIn.Password, "Shop")
+        End Using
         Dim Message As String = Mail()
         Assert.Contains("Backup of database: Shop at ", Message)
         Assert.Contains(" succeeded.", Message)
     End Sub
 
     <Fact>
-    Public Sub WrongPasswordLogsFailureAndMailsIt()
-        Dim Log As String() = RunAutomatic("wrong", Path.GetTempPath(), False)
+    Public Sub WrongPasswordLogsFailureMailsItAndKeepsPreviousBackups()
+        Dim Destination As String = Path.Combine(Path.GetTempPath(), "backups-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Destination)
+        File.WriteAllText(Path.Combine(Destination, "TalsaTia-200001010000.zip"), "older backup")
+
+        Dim Log As String() = RunAutomatic("wrong", Destination, True)
 
         Assert.Contains(Log, Function(Line) Line.EndsWith(vbTab & "Login failed for user 'sa'."))
         Assert.EndsWith(vbTab & "Could Not Create Backup", Log.Last())
         Assert.Contains(" failed.", Mail())
+        Assert.True(File.Exists(Path.Combine(Destination, "TalsaTia-200001010000.zip")))
+    End Sub
+
+    <Fact>
+    Public Sub FailedAttachIsReportedAsFailure()
+        Dim DataFile As String = Path.Combine(Sql.DataFolder, "Shop.mdf")
+        File.SetAttributes(DataFile, FileAttributes.ReadOnly)
+        Try
+            Dim Log As String() = RunAutomatic(SqlServerStandIn.Password, Path.GetTempPath(), False)
+
+            Assert.Contains(Log, Function(Line) Line.EndsWith("Operating system error 5: ""5(Access is denied.)""."))
+            Assert.EndsWith(vbTab & "Could Not Create Backup", Log.Last())
+            Assert.Contains(" failed.", Mail())
+        Finally
+            File.SetAttributes(DataFile, FileAttributes.Normal)
+            Using Form As New frmMain
+                Form.AttachDatabase(Sql.Server, SqlServerStandIn.User, SqlServerStandIn.Password, "Shop", DataFile, Path.Combine(Sql.DataFolder, "Shop_log.ldf"))
+            End Using
+        End Try
+    End Sub
+
+    ''' <summary>Clicks the window's button and gives back the caption of the message box that it shows, which it closes.</summary>
+    Private Shared Function ClickAndCloseMessage(ByVal Window As frmMain, ByVal ButtonName As String) As String
+        Dim Caption As String = Nothing
+        Using Closer As New Timer With {.Interval = 100}
+            AddHandler Closer.Tick, Sub()
+                                        Dim Message As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(Open) Open IsNot Window)
+                                        If Message Is Nothing Then Return
+                                        Caption = Message.Text
+                                        Message.Close()
+                                    End Sub
+            Closer.Start()
+            CType(Window.Controls.Find(ButtonName, True).Single(), Button).PerformClick()
+        End Using
+        Return Caption
+    End Function
+
+    <Fact>
+    Public Sub TestAndRefreshShowTheirErrors()
+        Using Form As New frmMain
+            Form.Show()
+            Form.Controls.Find("txtServer", True).Single().Text = ""
+            Assert.Equal("Invalid Entry", ClickAndCloseMessage(Form, "cmdTestConnection"))
+
+            Form.Controls.Find("txtServer", True).Single().Text = Sql.Server
+            Form.Controls.Find("txtUser", True).Single().Text = SqlServerStandIn.User
+            Form.Controls.Find("txtPassword", True).Single().Text = "wrong"
+            Assert.Equal("Error While Refreshing Databases", ClickAndCloseMessage(Form, "cmdRefreshDatabases"))
+        End Using
     End Sub
 
     <Fact>

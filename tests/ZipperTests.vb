@@ -46,4 +46,18 @@ Public Class ZipperTests
             Assert.Equal("content of " & Name, File.ReadAllText(Path.Combine(Target, Name)))
         Next
     End Sub
+
+    <Fact>
+    Public Sub UnZipMakesFolderEntriesFolders()
+        Directory.CreateDirectory(Path.Combine(Work, "source", "empty"))
+        File.WriteAllText(Path.Combine(Work, "source", "top.txt"), "top")
+        Dim Archive As String = Path.Combine(Work, "folders.zip")
+        Dim Zip As New FastZip With {.CreateEmptyDirectories = True}
+        Zip.CreateZip(Archive, Path.Combine(Work, "source"), True, "")
+
+        Call New cZipper().UnZip(Archive, Path.Combine(Work, "target"))
+
+        Assert.True(Directory.Exists(Path.Combine(Work, "target", "empty")))
+        Assert.Equal("top", File.ReadAllText(Path.Combine(Work, "target", "top.txt")))
+    End Sub
 End Class

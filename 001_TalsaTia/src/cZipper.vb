@@ -60,18 +60,22 @@ Public Class cZipper
         End If
 
         zipStream = New ZipOutputStream(System.IO.File.Create(sOutput))
-        zipStream.SetLevel(CompressionLevel)
+        Try
+            zipStream.SetLevel(CompressionLevel)
 
-        m_lNumFilesTotal = Files.Length
+            m_lNumFilesTotal = Files.Length
+            m_lNumFilesPct = 0
 
-        strFile = ""
-        For Each strFile In Files
-            ZipFile(strFile, zipStream, 0)
-        Next
+            strFile = ""
+            For Each strFile In Files
+                ZipFile(strFile, zipStream, 0)
+            Next
 
-        ' Finish writes the archive directory; without it the zip cannot be read.
-        zipStream.Finish()
-        zipStream.Close()
+            ' Finish writes the archive directory; without it the zip cannot be read.
+            zipStream.Finish()
+        Finally
+            zipStream.Close()
+        End Try
         ZipFile = 0
     End Function
 
@@ -86,16 +90,23 @@ Public Class cZipper
         RaiseEvent ZipStarted()
 
         zipStream = New ZipOutputStream(System.IO.File.Create(sOutput))
-        zipStream.SetLevel(CompressionLevel)
+        Try
+            zipStream.SetLevel(CompressionLevel)
 
-        ' Totals must be known before zipping so the directory and file percentages have
-        ' denominators.
-        CountTotals(sPath)
+            ' Totals must be known before zipping so the directory and file percentages have
+            ' denominators; they and the counters start from 0 on each call.
+            m_lNumFilesTotal = 0
+            m_lNumFilesPct = 0
+            m_lNumDirsTotal = 0
+            m_lNumDirsPct = 0
+            CountTotals(sPath)
 
-        ZipDirectory(sPath, zipStream, 0)
+            ZipDirectory(sPath, zipStream, 0)
 
-        zipStream.Finish()
-        zipStream.Close()
+            zipStream.Finish()
+        Finally
+            zipStream.Close()
+        End Try
         ZipDirectory = 0
 
         RaiseEvent ZipComplete()
@@ -107,43 +118,48 @@ Public Class cZipper
         Dim sEntryName As String
         Dim sChunkData(2048) As [Byte]
         Dim lSize As Integer
-        Dim objFile As System.IO.FileStream
+        Dim objFile As System.IO.FileStream = Nothing
 
         Dim objZipStream As New ZipInputStream(System.IO.File.OpenRead(sInput))
         Dim objEntry As ZipEntry = Nothing
 
-        objEntry = objZipStream.GetNextEntry()
-        While objEntry IsNot Nothing
-            ' SharpZipLib stores entry names without a leading separator, so "\" is put back in
-            ' front before the name is joined to sPath.
-            sEntryName = "\" & objEntry.Name
-            sPathDir = sPath & System.IO.Path.GetDirectoryName(sEntryName)
-            sFileName = sPath & "\" & System.IO.Path.GetFileName(sEntryName)
-
-            ' Entries whose name resolves outside sPath, e.g. through "..", are skipped.
-            If IsInsideFolder(sPath, sPath & sEntryName) Then
-                System.IO.Directory.CreateDirectory(sPathDir)
-
-                If sFileName <> String.Empty Then
-                    objFile = System.IO.File.Create(sPath & sEntryName)
-
-                    lSize = 2048
-                    While True
-                        ' Read returns 0 at the end of the current entry, so this loop copies one
-                        ' entry only.
-                        lSize = objZipStream.Read(sChunkData, 0, sChunkData.Length)
-                        If lSize > 0 Then
-                            objFile.Write(sChunkData, 0, lSize)
-                        Else
-                            Exit While
-                        End If
-                    End While
-                    objFile.Close()
-                End If
-            End If
+        Try
             objEntry = objZipStream.GetNextEntry()
-        End While
-        objZipStream.Close()
+            While objEntry IsNot Nothing
+                ' SharpZipLib stores entry names without a leading separator, so "\" is put back in
+                ' front before the name is joined to sPath.
+                sEntryName = "\" & objEntry.Name
+                sPathDir = sPath & System.IO.Path.GetDirectoryName(sEntryName)
+                ' Folder entries end in a separator and so have an empty file name.
+                sFileName = System.IO.Path.GetFileName(sEntryName)
+
+                ' Entries whose name resolves outside sPath, e.g. through "..", are skipped.
+                If IsInsideFolder(sPath, sPath & sEntryName) Then
+                    System.IO.Directory.CreateDirectory(sPathDir)
+
+                    If sFileName <> String.Empty Then
+                        objFile = System.IO.File.Create(sPath & sEntryName)
+
+                        lSize = 2048
+                        While True
+                            ' Read returns 0 at the end of the current entry, so this loop copies one
+                            ' entry only.
+                            lSize = objZipStream.Read(sChunkData, 0, sChunkData.Length)
+                            If lSize > 0 Then
+                                objFile.Write(sChunkData, 0, lSize)
+                            Else
+                                Exit While
+                            End If
+                        End While
+                        objFile.Close()
+                    End If
+                End If
+                objEntry = objZipStream.GetNextEntry()
+            End While
+        Finally
+            If objFile IsNot Nothing Then objFile.Close()
+            objZipStream.Close()
+        End Try
     End Function
 
     Private Sub ZipFile(ByVal sInput As String, ByVal zipStream As ZipOutputStream, ByVal iLevel As Integer)
@@ -191,9 +207,9 @@ Public Class cZipper
         lSize = 2048
         lIndex = 0
 
-        ' Expected 2048-byte chunks, at least 1 so empty or small files do not divide by zero,
-        ' e.g. 10240 bytes gives 5 chunks of 20% each.
-        lNumIterTotal = CInt(lLenCurr / lSize)
+        ' Expected 2048-byte chunks, rounded up and at least 1 so empty files do not divide by
+        ' zero, e.g. 10240 bytes gives 5 chunks of 20% each.
+        lNumIterTotal = CInt(Math.Ceiling(lLenCurr / lSize))
         If lNumIterTotal < 1 Then
             lNumIterTotal = 1
         End If

@@ -11,6 +11,8 @@ Public Class frmMain
     Private BackupSettings As New Settings
     Private Automatic As Boolean = False
     Public WithEvents Zip As New cZipper
+    ' The name of the backup that ZipFiles made last, which DeletePrevious keeps.
+    Private ZipFileName As String = ""
 
 #End Region
 
@@ -57,9 +59,12 @@ Public Class frmMain
                         & "exec sp_detach_db [" & SafeName & "]"
 
         Connection = OpenConnection(Server:=Server, User:=User, Password:=Password, Database:="Master")
-        Dim Command As SqlCommand = GetCommand(CommandText:=SQLText, Connection:=Connection)
-        Command.ExecuteNonQuery()
-        Connection.Close()
+        Try
+            Dim Command As SqlCommand = GetCommand(CommandText:=SQLText, Connection:=Connection)
+            Command.ExecuteNonQuery()
+        Finally
+            Connection.Close()
+        End Try
         Return True
     End Function
     Public Function AttachDatabase(ByVal Server As String, ByVal User As String, ByVal Password As String, ByVal DBName As String, ByVal DBPath As String, ByVal LogPath As String) As Boolean
@@ -74,14 +79,20 @@ Public Class frmMain
             Connection = OpenConnection(Server:=Server, User:=User, Password:=Password, Database:="Master")
             Dim Command As SqlCommand = GetCommand(CommandText:=SQLText, Connection:=Connection)
             RowsAffected = Command.ExecuteNonQuery()
+            ' The database keeps the SINGLE_USER mode that DetachDatabase set, so it is opened to
+            ' all users again.
+            GetCommand(CommandText:="ALTER DATABASE [" & DBName.Replace("]", "]]") & "] SET MULTI_USER", Connection:=Connection).ExecuteNonQuery()
             ' ExecuteNonQuery returns -1 when no row count is reported, which is what a successful
-            ' sp_attach_db gives. Any other count, or any exception, is reported as False.
+            ' sp_attach_db gives. Any other count, or any exception, is reported as False; the
+            ' exception's message is shown and logged.
             If RowsAffected = -1 Then
                 Return True
             Else
                 Return False
             End If
         Catch ex As Exception
+            If Not Automatic Then MessageBox.Show(ex.Message, "Error While Attaching Database", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LogHelper.WriteLog("Backup", Date.Now & vbTab & ex.Message)
             Return False
         Finally
             If Connection IsNot Nothing Then Connection.Close()
@@ -90,11 +101,15 @@ Public Class frmMain
     Public Function ExecuteQuery(ByVal Server As String, ByVal User As String, ByVal Password As String, ByVal DBName As String, ByVal SQL As String) As DataTable
         Dim Table As New DataTable
         Dim Connection As DbConnection = OpenConnection(Server:=Server, User:=User, Password:=Password, Database:=DBName)
-        Dim Command As SqlCommand = GetCommand(CommandText:=SQL, Connection:=Connection)
-        ' CloseConnection ties the connection's lifetime to the reader, so closing the reader also
-        ' closes the connection.
-        Dim Reader As SqlDataReader = Command.ExecuteReader(CommandBehavior.CloseConnection)
-        Table.Load(Reader)
+        Try
+            Dim Command As SqlCommand = GetCommand(CommandText:=SQL, Connection:=Connection)
+            ' CloseConnection ties the connection's lifetime to the reader, so closing the reader also
+            ' closes the connection.
+            Dim Reader As SqlDataReader = Command.ExecuteReader(CommandBehavior.CloseConnection)
+            Table.Load(Reader)
+        Finally
+            Connection.Close()
+        End Try
         Return Table
     End Function
     Public Function GetDatabaseList(ByVal Server As String, ByVal User As String, ByVal Password As String) As DataTable
@@ -105,10 +120,9 @@ Public Class frmMain
         Return Table
     End Function
     Private Function Validations() As Boolean
-        ' This throws instead of returning False, so the Exit Sub in the caller is never reached
-        ' through a False result.
         If txtServer.Text.Length = 0 Then
-            Throw New Exception("You must specify a Server to connect to.")
+            MessageBox.Show("You must specify a Server to connect to.", "Invalid Entry", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         End If
         Return True
     End Function
@@ -211,10 +225,6 @@ Public Class frmMain
                 Try
                     LogHelper.WriteLog("Backup", Date.Now & vbTab & "Backup Started")
                     Dim InSettings As Settings = BackupSettings
-                    If InSettings.DeletePrevious Then
-                        SetStep("Deleting Previous Backups")
-                        DeletePrevious()
-                    End If
 
                     SetStep("Detaching Database")
                     ' File paths must be read while the database is still attached, because a
@@ -251,11 +261,14 @@ Public Class frmMain
                     End If
 
                     SetStep("Attaching Database")
-                    ' Attach runs whether or not the zip worked. Its result is not checked,
-                    ' because AttachDatabase returns False instead of throwing.
-                    AttachDatabase(InSettings.Server, InSettings.User, InSettings.Password, InSettings.Database, PrimaryFileGroupZip, PrimaryFileGroupLog)
-
-                    If FetchPrimaryFileGroupZip Then
+                    ' Attach runs whether or not the zip worked. AttachDatabase returns False
+                    ' instead of throwing, and a database left detached is no complete backup.
+                    If AttachDatabase(InSettings.Server, InSettings.User, InSettings.Password, InSettings.Database, PrimaryFileGroupZip, PrimaryFileGroupLog) And FetchPrimaryFileGroupZip Then
+                        ' Previous backups are deleted only once the new one exists.
+                        If InSettings.DeletePrevious Then
+                            SetStep("Deleting Previous Backups")
+                            DeletePrevious()
+                        End If
                         BackupComplete = True
                     End If
                 Catch ex As Exception
@@ -301,8 +314,7 @@ Public Class frmMain
         End If
         ''Finished All Steps
         Me.Enabled = True
-        ' BackupComplete is True only when both detach and zip succeeded, whatever the attach
-        ' result.
+        ' BackupComplete is True only when detach, zip and attach all succeeded.
         If Not BackupComplete Then
             If Not Automatic Then MessageBox.Show("Could Not Create Backup", "Error While Backing Up Database", MessageBoxButtons.OK, MessageBoxIcon.Error)
             LogHelper.WriteLog("Backup", Date.Now & vbTab & "Could Not Create Backup")
@@ -319,13 +331,13 @@ Public Class frmMain
         End If
     End Sub
     Private Sub DeletePrevious()
-        ' The pattern matches the names ZipFiles produces. GetFiles is outside the Try, so a
-        ' missing folder throws into StartBackup's Catch before anything is detached. Deletion
+        ' The pattern matches the names ZipFiles produces; the one it made last is kept. Deletion
         ' stops at the first file that fails, and that error is only logged.
         Dim Files As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(txtDestination.Text, FileIO.SearchOption.SearchTopLevelOnly, "TalsaTia-*.zip")
         Try
             Dim File As String
             For Each File In Files
+                If System.IO.Path.GetFileName(File) = ZipFileName Then Continue For
                 My.Computer.FileSystem.DeleteFile(File)
                 LogHelper.WriteLog("Backup", Date.Now & vbTab & "Deleted " & File)
             Next
@@ -344,7 +356,7 @@ Public Class frmMain
         Try
             ' The timestamp has minute precision (12 digits), so two runs in the same minute
             ' produce the same file name.
-            Dim ZipFileName As String = "TalsaTia-" & Format(Date.Now, "yyyyMMddHHmm") & ".zip"
+            ZipFileName = "TalsaTia-" & Format(Date.Now, "yyyyMMddHHmm") & ".zip"
             Zip.ZipFile(My.Computer.FileSystem.CombinePath(txtDestination.Text, ZipFileName), FName1, FName2)
             Return True
         Catch ex As Exception
@@ -359,7 +371,11 @@ Public Class frmMain
 #Region " Handlers "
 
     Private Sub cmdRefreshDatabases_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRefreshDatabases.Click
-        FillDatabases()
+        Try
+            FillDatabases()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error While Refreshing Databases", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
     End Sub
     Private Sub FillDatabases()
         Dim dt As DataTable = GetDatabaseList(txtServer.Text, txtUser.Text, txtPassword.Text)

@@ -62,6 +62,7 @@ Public Class LogHelper
                 Loop While My.Computer.FileSystem.FileExists(NewFileName)
                 ' OK found a new name, just rename the exiting file
                 My.Computer.FileSystem.RenameFile(FileName, My.Computer.FileSystem.GetFileInfo(NewFileName).Name)
+                RetVal = True
             End If
         End If
 

@@ -8,6 +8,10 @@ Imports System.Threading
 Module Program
     ''' <summary>Name, data file and log file of each attached database, by name in any case.</summary>
     Public ReadOnly Databases As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>Data files of the databases set to SINGLE_USER; the mode stays with the files through detach and attach.</summary>
+    Public ReadOnly SingleUserFiles As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>The open client connections.</summary>
+    Public ReadOnly Sessions As New List(Of TdsConnection)
     Public LoginName As String
     Public LoginPassword As String
 
@@ -78,7 +82,20 @@ Module Program
                 If Not Databases.ContainsKey(Name) Then
                     Answer.Fail(15010, "The database '" & Name & "' does not exist. Supply a valid database name.")
                 Else
+                    SingleUserFiles.Add(Databases(Name)(1))
                     Databases.Remove(Name)
+                    Answer.Done(0, 0)
+                End If
+                Return
+            End If
+
+            Found = Regex.Match(Text, "^ALTER DATABASE " & Bracketed & " SET MULTI_USER$", RegexOptions.IgnoreCase)
+            If Found.Success Then
+                Dim Name As String = Found.Groups(1).Value.Replace("]]", "]")
+                If Not Databases.ContainsKey(Name) Then
+                    Answer.Fail(5011, "User does not have permission to alter database '" & Name & "', the database does not exist, or the database is not in a state that allows access checks.")
+                Else
+                    SingleUserFiles.Remove(Databases(Name)(1))
                     Answer.Done(0, 0)
                 End If
                 Return
@@ -92,6 +109,8 @@ Module Program
                     Answer.Fail(1801, "Database '" & Entry(0) & "' already exists. Choose a different database name.")
                 ElseIf Not File.Exists(Entry(1)) OrElse Not File.Exists(Entry(2)) Then
                     Answer.Fail(5120, "Unable to open the physical file """ & If(File.Exists(Entry(1)), Entry(2), Entry(1)) & """. Operating system error 2: ""2(The system cannot find the file specified.)"".")
+                ElseIf File.GetAttributes(Entry(1)).HasFlag(FileAttributes.ReadOnly) Then
+                    Answer.Fail(5120, "Unable to open the physical file """ & Entry(1) & """. Operating system error 5: ""5(Access is denied.)"".")
                 Else
                     Databases(Entry(0)) = Entry
                     Answer.Done(0, 0)

@@ -7,6 +7,13 @@ Public Class TdsConnection
     Private LoginDatabase As String = "master"
     Private Database As String = "master"
 
+    ''' <summary>The connection's current database.</summary>
+    Public ReadOnly Property CurrentDatabase As String
+        Get
+            Return Database
+        End Get
+    End Property
+
     Public Sub New(ByVal Client As TcpClient)
         Me.Client = Client
         Stream = Client.GetStream()
@@ -14,6 +21,9 @@ Public Class TdsConnection
 
     ''' <summary>Answers the client's messages until it closes the connection or fails to log in.</summary>
     Public Sub Serve()
+        SyncLock Databases
+            Sessions.Add(Me)
+        End SyncLock
         Try
             Dim Type, Status As Byte
             Dim Payload As Byte() = ReadMessage(Type, Status)
@@ -41,6 +51,9 @@ Public Class TdsConnection
         Catch ex As IOException
             ' The client went away.
         Finally
+            SyncLock Databases
+                Sessions.Remove(Me)
+            End SyncLock
             Client.Close()
         End Try
     End Sub
@@ -64,6 +77,10 @@ Public Class TdsConnection
                 Return False
             End If
             LoginDatabase = Databases(Requested)(0)
+            If SingleUserFiles.Contains(If(Databases(Requested)(1), "")) AndAlso Sessions.Any(Function(Other) Other IsNot Me AndAlso Other.CurrentDatabase = LoginDatabase) Then
+                Answer.Fail(924, "Database '" & LoginDatabase & "' is already open and can only have one user at a time.", 14)
+                Return False
+            End If
         End SyncLock
         Database = LoginDatabase
         Answer.LoginAccepted(Database)
