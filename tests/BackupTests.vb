@@ -63,6 +63,14 @@ Public Class BackupTests
         Return (From Message In Directory.GetFiles(Mailbox) Select Text = File.ReadAllText(Message) Where Text.Contains(Recipient)).Single()
     End Function
 
+    ''' <summary>A new destination folder that holds an older backup, TalsaTia-200001010000.zip.</summary>
+    Private Shared Function DestinationWithOlderBackup() As String
+        Dim Destination As String = Path.Combine(Path.GetTempPath(), "backups-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Destination)
+        File.WriteAllText(Path.Combine(Destination, "TalsaTia-200001010000.zip"), "older backup")
+        Return Destination
+    End Function
+
     Private Function AttachedDatabases() As String()
         Using Form As New frmMain
             Return (From Row As DataRow In Form.GetDatabaseList(Sql.Server, SqlServerStandIn.User, SqlServerStandIn.Password).Rows Select CStr(Row("DBName"))).ToArray()
@@ -76,9 +84,7 @@ Public Class BackupTests
 
     <Fact>
     Public Sub AutomaticBackupZipsBothFilesAttachesAgainAndMailsSuccess()
-        Dim Destination As String = Path.Combine(Path.GetTempPath(), "backups-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Destination)
-        File.WriteAllText(Path.Combine(Destination, "TalsaTia-200001010000.zip"), "older backup")
+        Dim Destination As String = DestinationWithOlderBackup()
 
         Dim Log As String() = RunAutomatic(SqlServerStandIn.Password, Destination, True)
 
@@ -105,9 +111,7 @@ Public Class BackupTests
 
     <Fact>
     Public Sub WrongPasswordLogsFailureMailsItAndKeepsPreviousBackups()
-        Dim Destination As String = Path.Combine(Path.GetTempPath(), "backups-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Destination)
-        File.WriteAllText(Path.Combine(Destination, "TalsaTia-200001010000.zip"), "older backup")
+        Dim Destination As String = DestinationWithOlderBackup()
 
         Dim Log As String() = RunAutomatic("wrong", Destination, True)
 
