@@ -187,12 +187,11 @@ Public Class frmMain
         Return True
     End Function
     Private Sub StartBackup()
-        Dim Success As Boolean = False
         Dim ValidSetup As Boolean = False
-        Dim FetchPrimaryFileGroupZip As Boolean = False
+        Dim FilesZipped As Boolean = False
         Dim BackupComplete As Boolean = False
         Dim DatabaseDetached As Boolean = False
-        Dim PrimaryFileGroupZip As String = ""
+        Dim PrimaryFileGroupData As String = ""
         Dim PrimaryFileGroupLog As String = ""
         If ValidateStart() Then
             ' Disabling the form blocks a second Start, since DoEvents during zipping would
@@ -232,13 +231,13 @@ Public Class frmMain
                     ' data file (fileid 1) first and the first log file (fileid 2) second. Only
                     ' those two rows are used.
                     Dim dt As DataTable = ExecuteQuery(InSettings.Server, InSettings.User, InSettings.Password, InSettings.Database, "SELECT * FROM sysfiles order by fileid")
-                    ''get primary filegroup zip 
+                    ''get primary filegroup data file
                     If dt.Rows.Count > 0 Then
                         Dim dr As DataRow = dt.Rows(0)
-                        PrimaryFileGroupZip = CStr(dr("filename"))
+                        PrimaryFileGroupData = CStr(dr("filename"))
                         ' Trim removes the trailing spaces that the fixed-width sysfiles filename
                         ' column pads on, which would otherwise become part of the path.
-                        PrimaryFileGroupZip = PrimaryFileGroupZip.Trim
+                        PrimaryFileGroupData = PrimaryFileGroupData.Trim
                     End If
                     ''get primary filegroup log
                     If dt.Rows.Count > 1 Then
@@ -254,16 +253,16 @@ Public Class frmMain
                     SetStep("Zipping files")
                     ' ZipFiles catches its own errors and returns False, so a failed zip still
                     ' falls through to the attach step below.
-                    If ZipFiles(PrimaryFileGroupZip, PrimaryFileGroupLog) Then
-                        FetchPrimaryFileGroupZip = True
+                    If ZipFiles(PrimaryFileGroupData, PrimaryFileGroupLog) Then
+                        FilesZipped = True
                     Else
-                        FetchPrimaryFileGroupZip = False
+                        FilesZipped = False
                     End If
 
                     SetStep("Attaching Database")
                     ' Attach runs whether or not the zip worked. AttachDatabase returns False
                     ' instead of throwing, and a database left detached is no complete backup.
-                    If AttachDatabase(InSettings.Server, InSettings.User, InSettings.Password, InSettings.Database, PrimaryFileGroupZip, PrimaryFileGroupLog) And FetchPrimaryFileGroupZip Then
+                    If AttachDatabase(InSettings.Server, InSettings.User, InSettings.Password, InSettings.Database, PrimaryFileGroupData, PrimaryFileGroupLog) And FilesZipped Then
                         ' Previous backups are deleted only once the new one exists.
                         If InSettings.DeletePrevious Then
                             SetStep("Deleting Previous Backups")
@@ -280,7 +279,7 @@ Public Class frmMain
                         ''Reattach database
                         SetStep("Attaching Database")
                         With BackupSettings
-                            AttachDatabase(.Server, .User, .Password, .Database, PrimaryFileGroupZip, PrimaryFileGroupLog)
+                            AttachDatabase(.Server, .User, .Password, .Database, PrimaryFileGroupData, PrimaryFileGroupLog)
                         End With
                     End If
                 End Try
