@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.Data.Common
 Imports System.Net
 Imports System.Net.Mail
 Imports Logging
@@ -68,7 +67,7 @@ Public Class frmMain
         Return True
     End Function
     Public Function AttachDatabase(ByVal Server As String, ByVal User As String, ByVal Password As String, ByVal DBName As String, ByVal DBPath As String, ByVal LogPath As String) As Boolean
-        Dim Connection As DbConnection = Nothing
+        Dim Connection As SqlConnection = Nothing
         Dim RowsAffected As Integer = 0
         Try
             ' Single quotes are doubled inside each literal. Order matters: filename1 must be the
@@ -100,7 +99,7 @@ Public Class frmMain
     End Function
     Public Function ExecuteQuery(ByVal Server As String, ByVal User As String, ByVal Password As String, ByVal DBName As String, ByVal SQL As String) As DataTable
         Dim Table As New DataTable
-        Dim Connection As DbConnection = OpenConnection(Server:=Server, User:=User, Password:=Password, Database:=DBName)
+        Dim Connection As SqlConnection = OpenConnection(Server:=Server, User:=User, Password:=Password, Database:=DBName)
         Try
             Dim Command As SqlCommand = GetCommand(CommandText:=SQL, Connection:=Connection)
             ' CloseConnection ties the connection's lifetime to the reader, so closing the reader also
@@ -113,11 +112,9 @@ Public Class frmMain
         Return Table
     End Function
     Public Function GetDatabaseList(ByVal Server As String, ByVal User As String, ByVal Password As String) As DataTable
-        Dim Table As New DataTable
         ' An empty database name gives an empty Initial Catalog, so the login's default database
         ' is used. has_dbaccess limits the list to databases this login can open.
-        Table = ExecuteQuery(Server, User, Password, "", "select name as DBName from master.dbo.sysdatabases where has_dbaccess(name) = 1 Order by name")
-        Return Table
+        Return ExecuteQuery(Server, User, Password, "", "select name as DBName from master.dbo.sysdatabases where has_dbaccess(name) = 1 Order by name")
     End Function
     Private Function Validations() As Boolean
         If txtServer.Text.Length = 0 Then
@@ -223,14 +220,13 @@ Public Class frmMain
             If ValidSetup Then
                 Try
                     LogHelper.WriteLog("Backup", Date.Now & vbTab & "Backup Started")
-                    Dim InSettings As Settings = BackupSettings
 
                     SetStep("Detaching Database")
                     ' File paths must be read while the database is still attached, because a
                     ' detached database cannot be queried. Ordering by fileid puts the primary
                     ' data file (fileid 1) first and the first log file (fileid 2) second. Only
                     ' those two rows are used.
-                    Dim dt As DataTable = ExecuteQuery(InSettings.Server, InSettings.User, InSettings.Password, InSettings.Database, "SELECT * FROM sysfiles order by fileid")
+                    Dim dt As DataTable = ExecuteQuery(BackupSettings.Server, BackupSettings.User, BackupSettings.Password, BackupSettings.Database, "SELECT * FROM sysfiles order by fileid")
                     ''get primary filegroup data file
                     If dt.Rows.Count > 0 Then
                         Dim dr As DataRow = dt.Rows(0)
@@ -245,7 +241,7 @@ Public Class frmMain
                         PrimaryFileGroupLog = CStr(dr("filename"))
                         PrimaryFileGroupLog = PrimaryFileGroupLog.Trim
                     End If
-                    DetachDatabase(InSettings.Server, InSettings.User, InSettings.Password, InSettings.Database)
+                    DetachDatabase(BackupSettings.Server, BackupSettings.User, BackupSettings.Password, BackupSettings.Database)
                     ' This flag is set only after detach returns, so the Catch re-attaches only a
                     ' database that really was detached.
                     DatabaseDetached = True
@@ -262,9 +258,9 @@ Public Class frmMain
                     SetStep("Attaching Database")
                     ' Attach runs whether or not the zip worked. AttachDatabase returns False
                     ' instead of throwing, and a database left detached is no complete backup.
-                    If AttachDatabase(InSettings.Server, InSettings.User, InSettings.Password, InSettings.Database, PrimaryFileGroupData, PrimaryFileGroupLog) And FilesZipped Then
+                    If AttachDatabase(BackupSettings.Server, BackupSettings.User, BackupSettings.Password, BackupSettings.Database, PrimaryFileGroupData, PrimaryFileGroupLog) And FilesZipped Then
                         ' Previous backups are deleted only once the new one exists.
-                        If InSettings.DeletePrevious Then
+                        If BackupSettings.DeletePrevious Then
                             SetStep("Deleting Previous Backups")
                             DeletePrevious()
                         End If
@@ -273,8 +269,6 @@ Public Class frmMain
                 Catch ex As Exception
                     If Not Automatic Then MessageBox.Show(ex.Message, "Error While Backing Up Database", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     LogHelper.WriteLog("Backup", Date.Now & vbTab & ex.Message)
-                    ' BackupSettings is the same object as InSettings, so re-attach uses the same
-                    ' server and file paths.
                     If DatabaseDetached Then
                         ''Reattach database
                         SetStep("Attaching Database")
@@ -351,7 +345,7 @@ Public Class frmMain
 
     End Sub
     Private Function ZipFiles(ByVal FName1 As String, ByVal FName2 As String) As Boolean
-        Zip.CompressionLevel = 9
+        Zip.CompressionLevel = ICSharpCode.SharpZipLib.Zip.Compression.Deflater.BEST_COMPRESSION
         Try
             ' The timestamp has minute precision (12 digits), so two runs in the same minute
             ' produce the same file name.
@@ -379,7 +373,6 @@ Public Class frmMain
     Private Sub FillDatabases()
         Dim dt As DataTable = GetDatabaseList(txtServer.Text, txtUser.Text, txtPassword.Text)
         Dim dr As DataRow
-        dr = Nothing
 
         cmbDatabases.Items.Clear()
         For Each dr In dt.Rows
@@ -389,7 +382,7 @@ Public Class frmMain
     Private Sub Zip_FileProgress(ByVal sFileName As String, ByVal iPercent As Integer) Handles Zip.FileProgress
         ' Values outside Minimum..Maximum are skipped because setting them would throw. DoEvents
         ' keeps the form painting while zipping runs on the UI thread.
-        If iPercent <= ProgressBar1.Maximum And iPercent >= ProgressBar1.Minimum Then ProgressBar1.Value = CInt(Format(iPercent, "##0"))
+        If iPercent <= ProgressBar1.Maximum And iPercent >= ProgressBar1.Minimum Then ProgressBar1.Value = iPercent
         My.Application.DoEvents()
     End Sub
     Private Sub SetStep(ByVal Message As String)
