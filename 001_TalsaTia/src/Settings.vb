@@ -8,11 +8,11 @@ Public Class Settings
 
 	'   XML Properties
 
-	Private _Server As String = ""
 	''' <summary>
 	''' XmlSerializer sets only the elements it finds, so any element missing from the file keeps
 	''' these empty or False defaults.
 	''' </summary>
+	Private _Server As String = ""
 	Private _User As String = ""
 	Private _Password As String = ""
 	Private _Database As String = ""

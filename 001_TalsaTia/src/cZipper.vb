@@ -15,7 +15,7 @@ Public Class cZipper
     Public Event ZipComplete()
     Public Event ZipStarted()
 
-    Private m_sOverWriteZipFile As Boolean
+    Private m_bOverWriteZipFile As Boolean
     Private m_iCompressionLevel As Integer
 
     Private m_lNumFilesTotal As Long
@@ -35,10 +35,10 @@ Public Class cZipper
 
     Public Property OverWriteZipFile() As Boolean
         Get
-            OverWriteZipFile = m_sOverWriteZipFile
+            OverWriteZipFile = m_bOverWriteZipFile
         End Get
         Set(ByVal Value As Boolean)
-            m_sOverWriteZipFile = Value
+            m_bOverWriteZipFile = Value
         End Set
     End Property
 
