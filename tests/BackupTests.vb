@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Windows.Forms
-Imports ICSharpCode.SharpZipLib.Zip
 Imports TalsaTia
 Imports Xunit
 
@@ -91,14 +90,7 @@ Public Class BackupTests
         Assert.EndsWith(vbTab & "Backup Complete", Log.Last())
         Dim Zip As String = Directory.GetFiles(Destination).Single()
         Assert.Matches("TalsaTia-\d{12}\.zip$", Zip)
-        Using Archive As New ZipFile(Zip)
-            Assert.Equal(2, CInt(Archive.Count))
-            For Each Name As String In {"Shop.mdf", "Shop_log.ldf"}
-                Using Reader As New StreamReader(Archive.GetInputStream(Archive.GetEntry(Name)))
-                    Assert.Equal(File.ReadAllText(Path.Combine(Sql.DataFolder, Name)), Reader.ReadToEnd())
-                End Using
-            Next
-        End Using
+        ZipperTests.AssertHoldsJust(Zip, Sql.DataFolder, "Shop.mdf", "Shop_log.ldf")
         Assert.Contains("Shop", AttachedDatabases())
         ' Other programs can use the database again, side by side.
         Using Form As New frmMain, First = Form.OpenConnection(Sql.Server, SqlServerStandIn.User, SqlServerStandIn.Password, "Shop"),

@@ -15,11 +15,16 @@ Public Class ZipperTests
 
         Assert.Equal(0, New cZipper().ZipFile(Archive, Path.Combine(Work, "Sales.mdf"), Path.Combine(Work, "Sales_log.ldf")))
 
+        AssertHoldsJust(Archive, Work, "Sales.mdf", "Sales_log.ldf")
+    End Sub
+
+    ''' <summary>Checks that the zip holds just the named files of the folder, each with its content.</summary>
+    Public Shared Sub AssertHoldsJust(ByVal Archive As String, ByVal Folder As String, ByVal ParamArray Names As String())
         Using Zip As New ZipFile(Archive)
-            Assert.Equal(2, CInt(Zip.Count))
-            For Each Name As String In {"Sales.mdf", "Sales_log.ldf"}
+            Assert.Equal(Names.Length, CInt(Zip.Count))
+            For Each Name As String In Names
                 Using Reader As New StreamReader(Zip.GetInputStream(Zip.GetEntry(Name)))
-                    Assert.Equal(File.ReadAllText(Path.Combine(Work, Name)), Reader.ReadToEnd())
+                    Assert.Equal(File.ReadAllText(Path.Combine(Folder, Name)), Reader.ReadToEnd())
                 End Using
             Next
         End Using
