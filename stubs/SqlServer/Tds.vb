@@ -7,13 +7,6 @@ Public Class TdsConnection
     Private LoginDatabase As String = "master"
     Private Database As String = "master"
 
-    ''' <summary>The connection's current database.</summary>
-    Public ReadOnly Property CurrentDatabase As String
-        Get
-            Return Database
-        End Get
-    End Property
-
     Public Sub New(ByVal Client As TcpClient)
         Me.Client = Client
         Stream = Client.GetStream()
@@ -77,7 +70,7 @@ Public Class TdsConnection
                 Return False
             End If
             LoginDatabase = Databases(Requested)(0)
-            If SingleUserFiles.Contains(If(Databases(Requested)(1), "")) AndAlso Sessions.Any(Function(Other) Other IsNot Me AndAlso Other.CurrentDatabase = LoginDatabase) Then
+            If SingleUserFiles.Contains(If(Databases(Requested)(1), "")) AndAlso Sessions.Any(Function(Other) Other IsNot Me AndAlso Other.Database = LoginDatabase) Then
                 Answer.Fail(924, "Database '" & LoginDatabase & "' is already open and can only have one user at a time.", 14)
                 Return False
             End If
